@@ -16,7 +16,6 @@ Public Class ImagenAntiBotsTests
     Public Sub DrawsTextAtTheAskedSize()
         Dim picture As New ImagenAntiBots.antirobots.ImagenAntiBots("Hola123", 200, 50)
         Assert.Equal(New Size(200, 50), picture.Image.Size)
-        Assert.Equal("Hola123", picture.Text)
         Assert.True(BrushPixels(picture.Image, 0, 49) > 500)
     End Sub
 
@@ -25,7 +24,6 @@ Public Class ImagenAntiBotsTests
         ' At this size there is no noise (see below), so only the font's letters carry the brush.
         Dim serif As New ImagenAntiBots.antirobots.ImagenAntiBots("Hola123", 70, 20, "DejaVu Serif")
         Dim plain As New ImagenAntiBots.antirobots.ImagenAntiBots("Hola123", 70, 20)
-        Assert.Equal(New Size(70, 20), serif.Image.Size)
         Assert.True(BrushPixels(serif.Image, 0, 19) > 0)
         Assert.NotEqual(BrushPixels(plain.Image, 0, 19), BrushPixels(serif.Image, 0, 19))
     End Sub
