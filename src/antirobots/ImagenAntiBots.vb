@@ -100,16 +100,17 @@ Namespace antirobots
             Dim size As Single = rect2.Height + 1
             Dim size2 As SizeF
 
-            Dim font As System.Drawing.Font
+            Dim font As System.Drawing.Font = Nothing
 
             ' The first try is the rectangle height in points, e.g. 50 for a 50-pixel-high
-            ' picture. The size then drops by one until the text fits the width.
+            ' picture. The size then drops by one until the text fits the width or reaches 1.
             Do
                 size = (size - 1)
+                If font IsNot Nothing Then font.Dispose()
                 font = New System.Drawing.Font(Me.m_familyName, size, System.Drawing.FontStyle.Bold)
                 size2 = graphics.MeasureString(Me.m_text, font)
 
-            Loop While size2.Width > rect2.Width
+            Loop While size2.Width > rect2.Width AndAlso size > 1
 
             Dim format As New StringFormat()
 
@@ -141,6 +142,7 @@ Namespace antirobots
 
             graphicsPath.Warp(points, rect2, matrix, WarpMode.Perspective)
 
+            hatchBrush.Dispose()
             hatchBrush = New HatchBrush(HatchStyle.OutlinedDiamond, System.Drawing.Color.Orange, System.Drawing.Color.BlueViolet)
 
             ' Text goes on after the background and before the noise, so the noise lies over the
@@ -165,6 +167,9 @@ Namespace antirobots
             font.Dispose()
             hatchBrush.Dispose()
             graphics.Dispose()
+            format.Dispose()
+            graphicsPath.Dispose()
+            matrix.Dispose()
 
             Me.m_image = bitmap
 
