@@ -90,27 +90,27 @@ Namespace antirobots
 
             graphics.SmoothingMode = SmoothingMode.AntiAlias
 
-            Dim rect2 As New RectangleF(0, 0, Me.m_width, Me.m_height)
+            Dim rect As New RectangleF(0, 0, Me.m_width, Me.m_height)
 
             Dim hatchBrush As New HatchBrush(HatchStyle.SmallConfetti, Color.LightGray, Color.White)
-            graphics.FillRectangle(hatchBrush, rect2)
+            graphics.FillRectangle(hatchBrush, rect)
 
             ' Adjust font size until text can be fitted within text
             ' bounds
-            Dim size As Single = rect2.Height + 1
-            Dim size2 As SizeF
+            Dim fontSize As Single = rect.Height + 1
+            Dim textSize As SizeF
 
             Dim font As System.Drawing.Font = Nothing
 
             ' The first try is the rectangle height in points, e.g. 50 for a 50-pixel-high
             ' picture. The size then drops by one until the text fits the width or reaches 1.
             Do
-                size = (size - 1)
+                fontSize = (fontSize - 1)
                 If font IsNot Nothing Then font.Dispose()
-                font = New System.Drawing.Font(Me.m_familyName, size, System.Drawing.FontStyle.Bold)
-                size2 = graphics.MeasureString(Me.m_text, font)
+                font = New System.Drawing.Font(Me.m_familyName, fontSize, System.Drawing.FontStyle.Bold)
+                textSize = graphics.MeasureString(Me.m_text, font)
 
-            Loop While size2.Width > rect2.Width AndAlso size > 1
+            Loop While textSize.Width > rect.Width AndAlso fontSize > 1
 
             Dim format As New StringFormat()
 
@@ -119,7 +119,7 @@ Namespace antirobots
 
             Dim graphicsPath As New GraphicsPath()
 
-            graphicsPath.AddString(Me.m_text, font.FontFamily, font.Style, font.Size, rect2, _
+            graphicsPath.AddString(Me.m_text, font.FontFamily, font.Style, font.Size, rect, _
                 format)
 
             ' Specify distortion factor
@@ -128,19 +128,19 @@ Namespace antirobots
             ' The corners are listed as top-left, top-right, bottom-left, bottom-right, and each
             ' moves inward by up to a quarter of its side, e.g. 49.75 pixels for width 200.
             Dim points() As PointF = { _
-                New PointF(m_random.Next(CInt(rect2.Width)) / distortion, _
-                    m_random.Next(CInt(rect2.Height)) / distortion), _
-                New PointF(rect2.Width - m_random.Next(CInt(rect2.Width)) / distortion, _
-                    m_random.Next(CInt(rect2.Height)) / distortion), _
-                New PointF(m_random.Next(CInt(rect2.Width)) / distortion, _
-                    rect2.Height - m_random.Next(CInt(rect2.Height)) / distortion), _
-                New PointF(rect2.Width - m_random.Next(CInt(rect2.Width)) / distortion, _
-                    rect2.Height - m_random.Next(CInt(rect2.Height)) / distortion)}
+                New PointF(m_random.Next(CInt(rect.Width)) / distortion, _
+                    m_random.Next(CInt(rect.Height)) / distortion), _
+                New PointF(rect.Width - m_random.Next(CInt(rect.Width)) / distortion, _
+                    m_random.Next(CInt(rect.Height)) / distortion), _
+                New PointF(m_random.Next(CInt(rect.Width)) / distortion, _
+                    rect.Height - m_random.Next(CInt(rect.Height)) / distortion), _
+                New PointF(rect.Width - m_random.Next(CInt(rect.Width)) / distortion, _
+                    rect.Height - m_random.Next(CInt(rect.Height)) / distortion)}
 
             Dim matrix As New Matrix()
             matrix.Translate(1, 3)
 
-            graphicsPath.Warp(points, rect2, matrix, WarpMode.Perspective)
+            graphicsPath.Warp(points, rect, matrix, WarpMode.Perspective)
 
             hatchBrush.Dispose()
             hatchBrush = New HatchBrush(HatchStyle.OutlinedDiamond, System.Drawing.Color.Orange, System.Drawing.Color.BlueViolet)
@@ -150,11 +150,11 @@ Namespace antirobots
             graphics.FillPath(hatchBrush, graphicsPath)
 
             ' Add "noise" to the image to thwart Optical Character Recognition (OCR) software
-            Dim max As Integer = Math.Max(CInt(rect2.Width), CInt(rect2.Height))
+            Dim max As Integer = Math.Max(CInt(rect.Width), CInt(rect.Height))
             ' One dot per 30 pixels of area, e.g. 200×50 gives 333 dots.
-            For i As Integer = 0 To CInt((rect2.Width * rect2.Height / 30.0F)) - 1
-                Dim x As Integer = m_random.Next(CInt(rect2.Width))
-                Dim y As Integer = m_random.Next(CInt(rect2.Height))
+            For i As Integer = 0 To CInt((rect.Width * rect.Height / 30.0F)) - 1
+                Dim x As Integer = m_random.Next(CInt(rect.Width))
+                Dim y As Integer = m_random.Next(CInt(rect.Height))
                 ' Dots are smaller than max/50 pixels, e.g. 0 to 3 for max 200; when max is below
                 ' 75, every dot has zero size.
                 Dim w As Integer = m_random.Next(CInt(max / 50))
