@@ -43,7 +43,7 @@ Namespace antirobots
             End Get
         End Property
 
-        Private m_random As New System.Random()
+        Private m_random As New Random()
 
         Public Sub New(ByVal s As String, ByVal width As Integer, ByVal height As Integer)
             Me.m_text = s
@@ -100,14 +100,14 @@ Namespace antirobots
             Dim fontSize As Single = rect.Height + 1
             Dim textSize As SizeF
 
-            Dim font As System.Drawing.Font = Nothing
+            Dim font As Font = Nothing
 
             ' The first try is the rectangle height in points, e.g. 50 for a 50-pixel-high
             ' picture. The size then drops by one until the text fits the width or reaches 1.
             Do
-                fontSize = (fontSize - 1)
+                fontSize = fontSize - 1
                 If font IsNot Nothing Then font.Dispose()
-                font = New System.Drawing.Font(Me.m_familyName, fontSize, System.Drawing.FontStyle.Bold)
+                font = New Font(Me.m_familyName, fontSize, FontStyle.Bold)
                 textSize = graphics.MeasureString(Me.m_text, font)
 
             Loop While textSize.Width > rect.Width AndAlso fontSize > 1
@@ -143,7 +143,7 @@ Namespace antirobots
             graphicsPath.Warp(points, rect, matrix, WarpMode.Perspective)
 
             hatchBrush.Dispose()
-            hatchBrush = New HatchBrush(HatchStyle.OutlinedDiamond, System.Drawing.Color.Orange, System.Drawing.Color.BlueViolet)
+            hatchBrush = New HatchBrush(HatchStyle.OutlinedDiamond, Color.Orange, Color.BlueViolet)
 
             ' Text goes on after the background and before the noise, so the noise lies over the
             ' letters.
@@ -152,7 +152,7 @@ Namespace antirobots
             ' Add "noise" to the image to thwart Optical Character Recognition (OCR) software
             Dim max As Integer = Math.Max(CInt(rect.Width), CInt(rect.Height))
             ' One dot per 30 pixels of area, e.g. 200×50 gives 333 dots.
-            For i As Integer = 0 To CInt((rect.Width * rect.Height / 30.0F)) - 1
+            For i As Integer = 0 To CInt(rect.Width * rect.Height / 30.0F) - 1
                 Dim x As Integer = m_random.Next(CInt(rect.Width))
                 Dim y As Integer = m_random.Next(CInt(rect.Height))
                 ' Dots are smaller than max/50 pixels, e.g. 0 to 3 for max 200; when max is below
